@@ -397,8 +397,8 @@ Module BMSH
                 sizes(2) = Int((cd(2) / cd(0)) * 300)
             End If
         End If
-        b = New Bitmap(sizes(0), sizes(1), Imaging.PixelFormat.Format16bppRgb555)
-        b2 = New Bitmap(sizes(0), sizes(2), Imaging.PixelFormat.Format16bppRgb555)
+        b = New Bitmap(sizes(0), sizes(1), Imaging.PixelFormat.Format24bppRgb)
+        b2 = New Bitmap(sizes(0), sizes(2), Imaging.PixelFormat.Format24bppRgb)
         Dim g, g2 As Graphics
         g = Graphics.FromImage(b)
         g2 = Graphics.FromImage(b2)
