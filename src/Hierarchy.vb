@@ -187,7 +187,8 @@ Module Hier
             FindParent(h.ROOT, node)
 
         Next
-        ReDim h.postdata(0 To FileLen(fname) - Seek(f) - 1 - 3)
+        ' Seek is 1-based, so FileLen - Seek + 1 bytes follow the hierarchy.
+        ReDim h.postdata(0 To FileLen(fname) - Seek(f))
         FileGet(f, h.postdata)
         FileClose(f)
         ReadHier = h
@@ -261,6 +262,8 @@ Module Hier
         UpdateLensAndCount(h)
         Dim file As Integer
         file = FreeFile()
+        ' Binary mode does not cut an existing file, so an old, longer file is removed first.
+        If Dir(fname) <> "" Then Kill(fname)
         FileOpen(file, fname, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
         FilePut(file, h.predata)
         ' predata ends with FORM length (4) and "DTRMHIER" (8), so going back 12 lands on the FORM
