@@ -1,9 +1,9 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One test a job, through Form1 as the program joins it. Reflection reaches a private member only
-''' past a modal dialog (the file dialogs of Open and Save, Form2.ShowDialog), and raises the
-''' controls' own events.
+''' One test a job, through Form1 as the program joins it (Exit through the program itself, since
+''' End stops the process). Reflection reaches a private member only past a modal dialog (the file
+''' dialogs of Open and Save, Form2.ShowDialog), and raises the controls' own events.
 ''' </summary>
 Public Class JobTests
     Private Const Hidden = BindingFlags.NonPublic Or BindingFlags.Instance
@@ -156,6 +156,20 @@ Public Class JobTests
             ' World (1.75, 2.5, 0) less A and Root.
             Assert.Equal({-0.25, -2.5, 0}, CType(b.Tag, Hier.HierEntry).pos)
             Assert.Equal({"-.25", "-2.5", " 0"}, Texts(b.Nodes(0).Nodes(0)))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub ExitEndsTheProgram()
+        ' xdotool presses Alt+F, E in the program's window. DoEvents first sends off the closing of
+        ' this process's own windows, so only the program's is found.
+        Application.DoEvents()
+        Using p = Process.Start("mono", """" & GetType(Form1).Assembly.Location & """")
+            Process.Start("xdotool", "search --sync --onlyvisible --name ""HardED v0.81a"" windowfocus --sync key alt+f e").WaitForExit(30000)
+            Dim ended = p.WaitForExit(10000)
+            If Not ended Then p.Kill()
+            Assert.True(ended)
+            Assert.Equal(0, p.ExitCode)
         End Using
     End Sub
 End Class
