@@ -268,8 +268,8 @@ AddNewNode:
         If HTree.SelectedNode.Tag Is Nothing Then Exit Sub
         Dim hent As Hier.HierEntry
         hent = CType(HTree.SelectedNode.Tag, Hier.HierEntry)
-        ' The root entry is recognised by its name and is never deleted.
-        If hent.name = "Root" Then Exit Sub
+        ' The root entry, known by its name or by having no parent node, is never deleted.
+        If hent.name = "Root" Or HTree.SelectedNode.Parent Is Nothing Then Exit Sub
         Dim phent As Hier.HierEntry
         ' Entry, then "Children", then the parent entry.
         phent = CType(HTree.SelectedNode.Parent.Parent.Tag, Hier.HierEntry)
@@ -277,7 +277,7 @@ AddNewNode:
         Dim temphier(phent.nch - 2) As Hier.HierEntry
         Dim i As Integer
         For i = 0 To phent.nch - 1
-            If (phent.children(i).name = hent.name) Then
+            If (phent.children(i) Is hent) Then
                 If i > 0 Then
                     Array.Copy(phent.children, 0, temphier, 0, i)
                 End If

@@ -100,7 +100,18 @@ Public Class JobTests
             f.MenuItem7.PerformClick()
             Assert.Equal({"C"}, Texts(root.Nodes(1)))
             Assert.Equal({"C"}, CType(root.Tag, Hier.HierEntry).children.Select(Function(c) c.name))
+            ' A new sibling renamed to C: deleting it leaves the first C in the data.
             f.HTree.SelectedNode = root
+            f.MenuItem6.PerformClick()
+            Dim twin = root.Nodes(1).Nodes(1)
+            Raise(f.HTree, "OnAfterLabelEdit", New NodeLabelEditEventArgs(twin, "C"))
+            f.HTree.SelectedNode = twin
+            f.MenuItem7.PerformClick()
+            Assert.Equal({root.Nodes(1).Nodes(0).Tag}, CType(root.Tag, Hier.HierEntry).children)
+            ' Root is refused by its name, and once renamed as the top node.
+            f.HTree.SelectedNode = root
+            f.MenuItem7.PerformClick()
+            Raise(f.HTree, "OnAfterLabelEdit", New NodeLabelEditEventArgs(root, "Top"))
             f.MenuItem7.PerformClick()
             Assert.Same(root, f.HTree.Nodes(0))
         End Using
