@@ -434,7 +434,10 @@ Module BMSH
 
     Public Function GetShipMeshData(ByVal f As Integer)
         'Put the pointer in the right place, then read the files..
-        SeekToBMSH(f)
+        If Not SeekToBMSH(f) Then
+            frm = Nothing
+            Return Nothing
+        End If
         Dim temp As Long
         ' The type id and size that follow the BMSH tag are read only to step past them before the
         ' mesh count.

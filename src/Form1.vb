@@ -74,6 +74,7 @@ Public Class Form1
         If (OpenFileDialog1.ShowDialog() = DialogResult.OK) Then
             HTree.Nodes.Clear()
             h = Hier.ReadHier(OpenFileDialog1.FileName)
+            If h Is Nothing Then Exit Sub
             ' Nothing as the parent puts the root at the top level of the tree.
             addToList(h.ROOT, Nothing)
             ' Numbering for new entry names restarts with each opened file.
@@ -220,6 +221,8 @@ AddNewNode:
             If HTree.SelectedNode Is Nothing Then Exit Sub
             ' World-space editing works only from a "Position" node, whose entry is two levels up.
             If HTree.SelectedNode.Text <> "Position" Then Exit Sub
+            ' A file without meshes has no views to pick in.
+            If BMSH.frm Is Nothing Then Exit Sub
             Dim hent As Hier.HierEntry
             hent = CType(HTree.SelectedNode.Parent.Parent.Tag, Hier.HierEntry)
             Dim ppos() As Single

@@ -122,7 +122,10 @@ Module Hier
         GetShipMeshData(f)
         Seek(f, 1)
         Dim h As New Hierarchy
-        SeekHier(f)
+        If Not SeekHier(f) Then
+            FileClose(f)
+            Return Nothing
+        End If
         ' Seek is 1-based, so this sizes predata to everything up to and including the "DTRMHIER"
         ' tag.
         ReDim h.predata(0 To Seek(f) - 2)

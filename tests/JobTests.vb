@@ -57,6 +57,10 @@ Public Class JobTests
                 Assert.Contains(Color.Black.ToArgb(), From x In Enumerable.Range(0, b.Width), y In Enumerable.Range(0, b.Height) Select b.GetPixel(x, y).ToArgb())
             Next
         End Using
+        ' Without the mesh form the tree still opens.
+        Using g = Opened(Sample(meshForm:="NONE"))
+            Assert.Equal({"Data", "Children"}, Texts(g.HTree.Nodes(0)))
+        End Using
     End Sub
 
     <Fact>
@@ -167,6 +171,13 @@ Public Class JobTests
             ' World (1.75, 2.5, 0) less A and Root.
             Assert.Equal({-0.25, -2.5, 0}, CType(b.Tag, Hier.HierEntry).pos)
             Assert.Equal({"-.25", "-2.5", " 0"}, Texts(b.Nodes(0).Nodes(0)))
+        End Using
+        ' A file without meshes has no views, so 't' opens none and leaves the position.
+        Using g = Opened(Sample(meshForm:="NONE"))
+            Assert.Null(BMSH.frm)
+            g.HTree.SelectedNode = g.HTree.Nodes(0).Nodes(0).Nodes(0)
+            Raise(g.HTree, "OnKeyPress", New KeyPressEventArgs("t"c))
+            Assert.Equal({0, 5, 0}, CType(g.HTree.Nodes(0).Tag, Hier.HierEntry).pos)
         End Using
     End Sub
 

@@ -46,8 +46,8 @@ Module TestFile
 
     ''' <summary>Root at (0,5,0) with A at (2,0,0) and C at (0,0,3); B at (1,0,0) under A. By
     ''' default BMSH counts two meshes that span (-4,-3,-2) to (10,8,6); other bytes go between the
-    ''' two FORMs. Returns the path of a new file.</summary>
-    Function Sample(Optional count As Integer = 2, Optional meshes As Byte()() = Nothing, Optional other As Byte() = Nothing) As String
+    ''' two FORMs; another meshForm tag hides the meshes. Returns the path of a new file.</summary>
+    Function Sample(Optional count As Integer = 2, Optional meshes As Byte()() = Nothing, Optional other As Byte() = Nothing, Optional meshForm As String = "HVMD") As String
         Dim n As New MemoryStream, w As New BinaryWriter(n)
         Tag(w, "MULT") : w.Write(0) : w.Write(4) : Tag(w, "MTRL") : w.Write(3) : Tag(w, "abc")
         w.Write(0) : Tag(w, "DIM3") : w.Write(0) : Tag(w, "BMSH") : w.Write(0) : w.Write(0) : w.Write(count)
@@ -60,7 +60,7 @@ Module TestFile
             hw.Write(e)
         Next
         Dim f As New MemoryStream, fw As New BinaryWriter(f)
-        Tag(fw, "FORM") : BigEndian(fw, n.Length + 12) : Tag(fw, "HVMDNRML") : BigEndian(fw, n.Length) : fw.Write(n.ToArray())
+        Tag(fw, "FORM") : BigEndian(fw, n.Length + 12) : Tag(fw, meshForm & "NRML") : BigEndian(fw, n.Length) : fw.Write(n.ToArray())
         fw.Write(If(other, {}))
         Tag(fw, "FORM") : BigEndian(fw, h.Length + 12) : Tag(fw, "DTRMHIER") : BigEndian(fw, h.Length) : fw.Write(h.ToArray())
         Tag(fw, "FORM") : BigEndian(fw, 8) : Tag(fw, "TAILdata")
