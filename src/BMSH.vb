@@ -239,6 +239,7 @@ Module BMSH
         b2.DrawLine(p, a(0), a(2), c(0), c(2))
         b2.DrawLine(p, c(0), c(2), d(0), d(2))
         b2.DrawLine(p, d(0), d(2), a(0), a(2))
+        p.Dispose()
 
     End Function
 
@@ -408,7 +409,7 @@ Module BMSH
         For h = 0 To ns - 1
             For k = 0 To shp(h).noFcLists - 1
                 For j = 0 To shp(h).fcLst(k).noFcIdcs - 1 Step 3
-                    If j + 2 > UBound(shp(h).fcLst(k).faceIdx) Then
+                    If j + 2 >= shp(h).fcLst(k).noFcIdcs Then
                         Exit For
                     End If
                     ReDim n2(2)
@@ -419,6 +420,8 @@ Module BMSH
                 Next
             Next
         Next
+        g.Dispose()
+        g2.Dispose()
 
         ' The picture boxes are sized to match their bitmaps so each view shows unscaled.
         frm.sz = sizes

@@ -61,6 +61,11 @@ Public Class Form2
         gr.DrawLine(pen, ppx + 3, ppy - 3, ppx - 3, ppy + 3)
         gr2.DrawLine(pen, ppx - 3, ppz - 3, ppx + 3, ppz + 3)
         gr2.DrawLine(pen, ppx + 3, ppz - 3, ppx - 3, ppz + 3)
+        gr.Dispose()
+        gr2.Dispose()
+        pen.Dispose()
+        If Not PickerPicUp.Image Is Nothing Then PickerPicUp.Image.Dispose()
+        If Not PickerPicLeft.Image Is Nothing Then PickerPicLeft.Image.Dispose()
         PickerPicUp.Image = newbit1
         PickerPicLeft.Image = newbit2
     End Sub
