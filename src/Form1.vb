@@ -27,7 +27,7 @@ Public Class Form1
     ''' </summary>
     Private Sub addToList(ByRef he As Hier.HierEntry, ByRef tn As TreeNode)
 
-        Dim tn1, tn2, tn3, tn4 As TreeNode
+        Dim tn1, tn2 As TreeNode
         Dim i As Integer
         If (tn Is Nothing) = True Then
             tn1 = HTree.Nodes.Add(he.name)
@@ -39,7 +39,7 @@ Public Class Form1
         Dim tnr(3) As TreeNode
         Dim tns(3) As TreeNode
         Dim tnk(3) As TreeNode
-        Dim tna1, tnr1, tns1 As TreeNode
+        Dim tna1 As TreeNode
         Dim tnb(3) As TreeNode
         tna1 = tn1.Nodes.Add("Data")
         tna(0) = tna1.Nodes.Add("Position")
@@ -147,7 +147,7 @@ Public Class Form1
             Dim hent As Hier.HierEntry
             hent = CType(e.Node.Tag, Hier.HierEntry)
             hent.name = e.Label
-            Dim j, u As Integer
+            Dim j As Integer
             ' Direct children record their parent by name, so they are renamed along with it.
             For j = 0 To hent.nch - 1
                 hent.children(j).parentname = e.Label
@@ -176,13 +176,10 @@ Public Class Form1
             selectnode = selectnode.Parent
         End If
 AddNewNode:
-        Dim hc As Hier.HierEntry
-        Dim i, j As Integer
         h.count = h.count + 1
         Dim hn As Hier.HierEntry
         hn = CType(selectnode.Tag, Hier.HierEntry)    'hn is the selected node
-        Dim hent As New Hier.HierEntry
-        hc = hent
+        Dim hc As New Hier.HierEntry
         hn.nch = hn.nch + 1
         ReDim Preserve hn.children(hn.nch - 1)      'adding one on to the # of children
         ' Str gives a leading space, so names come out as "NewEntry 0", "NewEntry 1" and so on.
@@ -230,7 +227,6 @@ AddNewNode:
             ppos = hent.pos
             Dim firsttn As TreeNode
             firsttn = HTree.SelectedNode.Parent.Parent
-            Dim i As Integer
             ' Each Parent.Parent step goes through a "Children" node to the parent entry, and the
             ' loop stops at the root. Only positions are summed. For example, local (1,0,0) under
             ' (2,0,0) under root (0,5,0) gives (3,5,0).
