@@ -54,9 +54,7 @@ Module Hier
         FileGet(i, flip(2))
         FileGet(i, flip(1))
         FileGet(i, flip(0))
-        Dim temp As Long
-        temp = BitConverter.ToInt32(flip, 0)
-        ReadLFlip = temp
+        ReadLFlip = BitConverter.ToInt32(flip, 0)
     End Function
     Function ReadLong(ByVal i As Integer) As Long
         Dim l As Int32
