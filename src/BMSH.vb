@@ -255,7 +255,7 @@ Module BMSH
         Dim bls() As Boolean 'List of correct pointers
         Dim vrts() As vtx1B
         Dim j As Integer
-        Dim flc, faceCnt, hacktp As Long
+        Dim vtxCnt, fcListCnt, hacktp As Long
 
         ' The bounds start at zero rather than at the first vertex, so the range always includes
         ' the origin.
@@ -271,24 +271,24 @@ Module BMSH
             tag = ReadLong(f) 'STAT
             tag = ReadLong(f) '32-bit types
             If tag = 27 Then
-                flc = ReadLong(f) 'face list count
+                vtxCnt = ReadLong(f) 'vertex count
             Else
                 Return Nothing
             End If
             ' Each vertex read below takes ten 4-byte fields (three coordinates, sepr1, three
             ' normal values, sepr2, u, v), which is 40 bytes. A count that cannot fit in the
             ' remaining bytes is rejected before the array is sized.
-            If flc < 0 Or flc > BytesLeft(f) \ 40 Then
+            If vtxCnt < 0 Or vtxCnt > BytesLeft(f) \ 40 Then
                 Return Nothing
             End If
             ret(i - 1) = New shpMesh
 
-            ret(i - 1).noVtcs = flc
-            ReDim vrts(flc)
+            ret(i - 1).noVtcs = vtxCnt
+            ReDim vrts(vtxCnt)
 
             ' A new form is created for every mesh, and only the last one is filled by drawTris.
             frm = New Form2 'Create our new form, in which to plot the thing..
-            For j = 0 To flc - 1
+            For j = 0 To vtxCnt - 1
                 vrts(j) = New vtx1B
                 FileGet(f, vrts(j).vCo)
                 'Check the max's and min's
@@ -303,12 +303,12 @@ Module BMSH
             Next
             ret(i - 1).shipVtx = vrts 'We stick our vertex list in the shpMesh
             frm.Activate() 'Bring our new form to the front
-            faceCnt = readInt(f) 'Bring in our next type's dword
-            If faceCnt < 0 Or faceCnt > BytesLeft(f) \ 4 Then
+            fcListCnt = readInt(f) 'Bring in our next type's dword
+            If fcListCnt < 0 Or fcListCnt > BytesLeft(f) \ 4 Then
                 Return Nothing
             End If
-            ReDim bls(faceCnt)
-            For j = 1 To faceCnt
+            ReDim bls(fcListCnt)
+            For j = 1 To fcListCnt
                 hacktp = ReadLong(f)
                 ' Only face lists whose type dword is 514 are stored. cnt counts the stored ones,
                 ' so fcLst slots from cnt upward stay Nothing and noFcLists must bound any loop
@@ -323,8 +323,8 @@ Module BMSH
             Dim cnt As Integer
             Dim n, k1 As Long
             cnt = 0
-            ReDim ret(i - 1).fcLst(faceCnt - 1) 'We create an array with upper bounds = the number of face lists!
-            For j = 0 To faceCnt - 1
+            ReDim ret(i - 1).fcLst(fcListCnt - 1) 'We create an array with upper bounds = the number of face lists!
+            For j = 0 To fcListCnt - 1
                 n = ReadLong(f)
                 If n < 0 Then
                     Return Nothing
@@ -340,9 +340,9 @@ Module BMSH
                     ret(i - 1).fcLst(cnt).noFcIdcs = n
                     For k1 = 0 To n - 1
                         Dim idx As Integer = readInt(f)
-                        ' The vertex array holds flc + 1 slots and the last is never filled, so
-                        ' indices must stay below flc or GetPt would read a missing vertex.
-                        If idx < 0 Or idx >= flc Then
+                        ' The vertex array holds vtxCnt + 1 slots and the last is never filled, so
+                        ' indices must stay below vtxCnt or GetPt would read a missing vertex.
+                        If idx < 0 Or idx >= vtxCnt Then
                             Return Nothing
                         End If
                         ret(i - 1).fcLst(cnt).faceIdx(k1) = idx
@@ -441,11 +441,10 @@ Module BMSH
             frm = Nothing
             Return Nothing
         End If
-        Dim temp As Long
         ' The type id and size that follow the BMSH tag are read only to step past them before the
         ' mesh count.
-        temp = ReadLong(f) 'Typeid
-        temp = ReadLong(f) 'Size
+        ReadLong(f) 'Typeid
+        ReadLong(f) 'Size
         Dim ns As Long
         ns = ReadLong(f) 'We just bring in the value to here to use along the way..!!
         Dim ret() As shpMesh
