@@ -209,12 +209,12 @@ AddNewNode:
     End Sub
 
     Private Sub HTree_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles HTree.KeyPress
-        If CStr(e.KeyChar) = "e" Then
+        If e.KeyChar = "e"c Then
             If HTree.SelectedNode Is Nothing Then Exit Sub
             HTree.SelectedNode.BeginEdit()
             Exit Sub
         End If
-        If CStr(e.KeyChar) = "t" Then
+        If e.KeyChar = "t"c Then
             If HTree.SelectedNode Is Nothing Then Exit Sub
             ' World-space editing works only from a "Position" node, whose entry is two levels up.
             If HTree.SelectedNode.Text <> "Position" Then Exit Sub
