@@ -59,14 +59,14 @@ Module BMSH
                 s = ReadStr(f, 4)
                 If s = "MULT" Then
                     Dim chLng As Long
-                    chLng = ReadLong(f) 'MTcb
+                    ReadLong(f) 'MTcb
                     chLng = ReadLong(f)
-                    s = ReadStr(f, chLng) 'MTRL
+                    ReadStr(f, chLng) 'MTRL
                     chLng = ReadLong(f)
-                    s = ReadStr(f, chLng)
-                    chLng = ReadLong(f) 'DIM3
-                    s = ReadStr(f, 4)
-                    chLng = ReadLong(f)
+                    ReadStr(f, chLng)
+                    ReadLong(f) 'DIM3
+                    ReadStr(f, 4)
+                    ReadLong(f)
                     s = ReadStr(f, 4)
                     If s = "BMSH" Then
                         ' On success the file is left just after the BMSH tag, which
