@@ -252,10 +252,10 @@ Module BMSH
         Dim ret(ln) As shpMesh
         Dim i As Integer
         Dim tag As Long
-        Dim bls() As Boolean 'List of correct pointers
+        Dim keepList() As Boolean 'Which face lists are kept
         Dim vrts() As vtx1B
         Dim j As Integer
-        Dim vtxCnt, fcListCnt, hacktp As Long
+        Dim vtxCnt, fcListCnt, listType As Long
 
         ' The bounds start at zero rather than at the first vertex, so the range always includes
         ' the origin.
@@ -307,16 +307,16 @@ Module BMSH
             If fcListCnt < 0 Or fcListCnt > BytesLeft(f) \ 4 Then
                 Return Nothing
             End If
-            ReDim bls(fcListCnt)
+            ReDim keepList(fcListCnt)
             For j = 1 To fcListCnt
-                hacktp = ReadLong(f)
+                listType = ReadLong(f)
                 ' Only face lists whose type dword is 514 are stored. cnt counts the stored ones,
                 ' so fcLst slots from cnt upward stay Nothing and noFcLists must bound any loop
                 ' over fcLst.
-                If hacktp = 514 Then
-                    bls(j - 1) = True
+                If listType = 514 Then
+                    keepList(j - 1) = True
                 Else
-                    bls(j - 1) = False
+                    keepList(j - 1) = False
                 End If
             Next
 
@@ -329,7 +329,7 @@ Module BMSH
                 If n < 0 Then
                     Return Nothing
                 End If
-                If bls(j) = True Then
+                If keepList(j) = True Then
                     ' Kept indices are read as 2-byte shorts, so n indices need 2 * n bytes.
                     If n > BytesLeft(f) \ 2 Then
                         Return Nothing
